@@ -24,7 +24,7 @@ Partial Public Class Form1
     ' --- Subnet Handling Logic ---
 
     ' Event handler for the useSubnetCheckBox
-    Private Sub UpdateUIForSubnetMode(sender As Object, e As EventArgs)
+    Private Sub UpdateUIForSubnetMode(sender As Object, e As EventArgs) Handles useSubnetCheckBox.CheckedChanged
         Dim checkBox = TryCast(sender, CheckBox)
         If checkBox IsNot Nothing Then
             Dim useSubnet = checkBox.Checked
@@ -52,7 +52,7 @@ Partial Public Class Form1
     ' --- Build List Logic ---
 
     ' Event handler for the buildListCheckBox
-    Private Sub UpdateUIForBuildListMode(sender As Object, e As EventArgs)
+    Private Sub UpdateUIForBuildListMode(sender As Object, e As EventArgs) Handles buildListCheckBox.CheckedChanged
         Dim checkBox = TryCast(sender, CheckBox)
         If checkBox IsNot Nothing Then
             Dim isBuildListMode = checkBox.Checked
@@ -72,7 +72,7 @@ Partial Public Class Form1
     ' --- Ping Logic ---
 
     ' Event handler for the checkPingCheckBox
-    Private Sub UpdatePingControlsState(sender As Object, e As EventArgs)
+    Private Sub UpdatePingControlsState(sender As Object, e As EventArgs) Handles pingBeforeSshCheckBox.CheckedChanged
         Dim checkBox = TryCast(sender, CheckBox)
         If checkBox IsNot Nothing Then
             ' Enable/disable the ping attempts NumericUpDown and its label
@@ -118,7 +118,7 @@ Partial Public Class Form1
     ' --- Output Subfolder Logic ---
 
     ' Update the enable state of the new subfolder name field and button
-    Private Sub UpdateOutputSubfolderControlsState()
+    Private Sub UpdateOutputSubfolderControlsState() Handles saveOutputCheckBox.CheckedChanged, newSubfolderNameTextBox.TextChanged
         Dim saveOutputEnabled = saveOutputCheckBox.Checked
         Label9.Enabled = saveOutputEnabled
         outputSubfolderComboBox.Enabled = saveOutputEnabled ' Enable combo box only if saving output
@@ -131,7 +131,7 @@ Partial Public Class Form1
     ' --- Run Button State ---
 
     ' Update the run button state based on script/credential/target selection
-    Private Sub UpdateRunButtonState()
+    Private Sub UpdateRunButtonState() Handles subnetTextBox.TextChanged
         ' Placeholder entries such as "(No scripts found)" start with "(". Any item starting with
         ' "(" therefore counts as no selection, including a real file whose name starts with that
         ' character.
@@ -346,7 +346,7 @@ Partial Public Class Form1
             End If
 
             ' Step 1: Deserialize into data transfer objects
-            Dim loadedCredentialDTOs As List(Of CredentialInfoDTO) = System.Text.Json.JsonSerializer.Deserialize(Of List(Of CredentialInfoDTO))(jsonString, Nothing)
+            Dim loadedCredentialDTOs As List(Of CredentialInfoDTO) = System.Text.Json.JsonSerializer.Deserialize(Of List(Of CredentialInfoDTO))(jsonString, CType(Nothing, JsonSerializerOptions))
 
             ' Step 2: Iterate and Decrypt Passwords
             For Each dto As CredentialInfoDTO In loadedCredentialDTOs
@@ -442,7 +442,7 @@ Partial Public Class Form1
     End Sub
 
     ' Add button click handler - Uses in-memory list
-    Private Sub addCredentialButton_Click(sender As Object, e As EventArgs)
+    Private Sub addCredentialButton_Click(sender As Object, e As EventArgs) Handles addCredentialButton.Click
         Dim newCredential As New CredentialInfo()
         Dim username As String = usernameTextBox.Text.Trim()
         Dim password As String = passwordTextBox.Text ' Keep leading/trailing spaces for password
@@ -475,7 +475,7 @@ Partial Public Class Form1
     End Sub
 
     ' Remove button click handler - Uses in-memory list
-    Private Sub removeCredentialButton_Click(sender As Object, e As EventArgs)
+    Private Sub removeCredentialButton_Click(sender As Object, e As EventArgs) Handles removeCredentialButton.Click
         If credentialsListBox.SelectedItem Is Nothing Then
             MessageBox.Show(Me, "Please select a credential entry to delete.", "No Selection", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
@@ -516,7 +516,7 @@ Partial Public Class Form1
     End Sub
 
     ' Handle selection change in the credentials listbox
-    Private Sub credentialsListBox_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub credentialsListBox_SelectedIndexChanged(sender As Object, e As EventArgs) Handles credentialsListBox.SelectedIndexChanged
         ' Selecting an entry loads its plain password into passwordTextBox.
         If credentialsListBox.SelectedItem IsNot Nothing Then
             Dim selectedCredential = TryCast(credentialsListBox.SelectedItem, CredentialInfo)

@@ -70,8 +70,109 @@ Partial Public Class Form1
         LogMessage("Application settings prepared for saving.")
     End Sub
 
+    ' --- Form Load and Closing ---
+    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        appDataRootPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), APP_NAME)
+        globalScriptSubfolderPath = Path.Combine(appDataRootPath, GLOBAL_SCRIPTS_FOLDER_NAME)
+        networksRootPath = Path.Combine(appDataRootPath, NETWORKS_SUBFOLDER_NAME)
+        EnsureDirectoryExists(globalScriptSubfolderPath, "Global scripts folder")
+        EnsureDirectoryExists(Path.Combine(networksRootPath, DEFAULT_NETWORK_PROFILE_NAME), "Default network profile")
+        ' Selecting the profile fills the output subfolder box, which LoadApplicationSettings reads.
+        PopulateNetworkComboBox(My.Settings.LastSelectedNetwork)
+        LoadApplicationSettings()
+        PopulateScriptListDropdown()
+        SetUIEnabledState(True) : ResetProgress()
+    End Sub
+
+    Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
+        If cts IsNot Nothing AndAlso Not cts.IsCancellationRequested Then cts.Cancel()
+        SaveApplicationSettings()
+        My.Settings.Save()
+    End Sub
+
+    ' Creates the folder when missing; a failure is logged, not thrown.
+    Private Sub EnsureDirectoryExists(folderPath As String, description As String)
+        Try
+            If Not Directory.Exists(folderPath) Then
+                Directory.CreateDirectory(folderPath)
+                LogMessage($"Created {description}: '{folderPath}'")
+            End If
+        Catch ex As Exception
+            LogMessage($"Error creating {description} '{folderPath}': {ex.Message}", True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Hands a file or address to the system's opener. Mono's shell call only runs the target
+    ''' itself, and never reaches the desktop's opener (xdg-open) for a file or address it cannot
+    ''' run, so there the opener is called directly.
+    ''' </summary>
+    Friend Shared Sub StartWithShell(startInfo As ProcessStartInfo)
+        Try
+            Process.Start(startInfo)
+        Catch ex As System.ComponentModel.Win32Exception When Environment.OSVersion.Platform = PlatformID.Unix
+            Process.Start("xdg-open", $"""{startInfo.FileName}""")
+        End Try
+    End Sub
+
+    ' --- Network Profiles (each profile is a folder under networksRootPath) ---
+    Private Sub PopulateNetworkComboBox(profileToSelect As String)
+        networkComboBox.Items.Clear()
+        Try
+            networkComboBox.Items.AddRange(Directory.GetDirectories(networksRootPath).Select(Function(d) Path.GetFileName(d)).OrderBy(Function(n) n).ToArray())
+        Catch ex As Exception
+            LogMessage($"Error populating network profiles: {ex.Message}", True)
+        End Try
+        networkComboBox.SelectedItem = If(networkComboBox.Items.Contains(profileToSelect), profileToSelect, DEFAULT_NETWORK_PROFILE_NAME)
+        UpdateNetworkControlsState()
+    End Sub
+
+    Private Sub networkComboBox_SelectedIndexChanged(sender As Object, e As EventArgs) Handles networkComboBox.SelectedIndexChanged
+        If networkComboBox.SelectedItem Is Nothing Then Return
+        Dim profileName As String = networkComboBox.SelectedItem.ToString()
+        Dim profilePath As String = Path.Combine(networksRootPath, profileName)
+        routerSubfolderPath = Path.Combine(profilePath, ROUTERS_SUBFOLDER_NAME_CONST)
+        logsSubfolderPath = Path.Combine(profilePath, LOGS_SUBFOLDER_NAME_CONST)
+        deviceResponsesSubfolderPath = Path.Combine(profilePath, DEVICE_RESPONSES_SUBFOLDER_NAME_CONST)
+        credentialsFilePath = Path.Combine(profilePath, credentialsFileName)
+        EnsureDirectoryExists(routerSubfolderPath, "Routers folder") : EnsureDirectoryExists(logsSubfolderPath, "Logs folder") : EnsureDirectoryExists(deviceResponsesSubfolderPath, "Device Responses folder")
+        ' Scripts are global and stay as they are.
+        LoadCredentials() : PopulateRouterListsDropdown() : PopulateOutputSubfolderComboBox()
+        LogMessage($"Switched to network profile '{profileName}'.")
+        UpdateNetworkControlsState()
+    End Sub
+
+    Private Sub UpdateNetworkControlsState() Handles newNetworkNameTextBox.TextChanged
+        createNetworkButton.Enabled = Not String.IsNullOrWhiteSpace(newNetworkNameTextBox.Text)
+        deleteNetworkButton.Enabled = networkComboBox.SelectedItem IsNot Nothing AndAlso networkComboBox.SelectedItem.ToString() <> DEFAULT_NETWORK_PROFILE_NAME
+    End Sub
+
+    Private Sub createNetworkButton_Click(sender As Object, e As EventArgs) Handles createNetworkButton.Click
+        Dim newProfileName As String = SanitizeFilename(newNetworkNameTextBox.Text, True, False)
+        If String.IsNullOrWhiteSpace(newProfileName) Then MessageBox.Show("Invalid profile name.", "Invalid", MessageBoxButtons.OK, MessageBoxIcon.Warning) : Return
+        Dim newProfilePath As String = Path.Combine(networksRootPath, newProfileName)
+        If Directory.Exists(newProfilePath) Then MessageBox.Show($"Profile '{newProfileName}' exists.", "Exists", MessageBoxButtons.OK, MessageBoxIcon.Warning) : Return
+        EnsureDirectoryExists(newProfilePath, $"Network profile '{newProfileName}'")
+        newNetworkNameTextBox.Clear() : PopulateNetworkComboBox(newProfileName)
+    End Sub
+
+    Private Sub deleteNetworkButton_Click(sender As Object, e As EventArgs) Handles deleteNetworkButton.Click
+        ' The Default profile is never deleted.
+        If networkComboBox.SelectedItem Is Nothing OrElse networkComboBox.SelectedItem.ToString() = DEFAULT_NETWORK_PROFILE_NAME Then Return
+        Dim profileName As String = networkComboBox.SelectedItem.ToString()
+        If MessageBox.Show($"Delete network profile '{profileName}' with all its router lists, credentials, logs and device responses?", "Confirm", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
+            Try
+                Directory.Delete(Path.Combine(networksRootPath, profileName), True)
+                LogMessage($"Deleted network profile: {profileName}")
+            Catch ex As Exception
+                LogMessage($"Error deleting profile '{profileName}': {ex.Message}", True) : MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End Try
+            PopulateNetworkComboBox(DEFAULT_NETWORK_PROFILE_NAME)
+        End If
+    End Sub
+
     ' --- Create/Edit/Delete/Refresh Lists ---
-    Private Sub createListButton_Click(sender As Object, e As EventArgs)
+    Private Sub createListButton_Click(sender As Object, e As EventArgs) Handles createListButton.Click
         ' Uses NEW name, stores in routerSubfolderPath
         Dim newListName As String = InputBox("New router list name (e.g., 'branch.csv'):", "Create Router List", "")
         If Not String.IsNullOrWhiteSpace(newListName) Then
@@ -93,7 +194,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub editListButton_Click(sender As Object, e As EventArgs)
+    Private Sub editListButton_Click(sender As Object, e As EventArgs) Handles editListButton.Click
         ' Uses CURRENT name, from routerSubfolderPath
         If routerListComboBox.SelectedItem Is Nothing OrElse routerListComboBox.SelectedItem.ToString().StartsWith("(") Then MessageBox.Show("Select list to edit.", "Invalid", MessageBoxButtons.OK, MessageBoxIcon.Warning) : Return
         Dim filePath As String = Path.Combine(routerSubfolderPath, routerListComboBox.SelectedItem.ToString())
@@ -102,13 +203,13 @@ Partial Public Class Form1
         Try
             ' On .NET 8, UseShellExecute defaults to False. It must be True to open a data file
             ' with the program Windows associates with it.
-            Process.Start(New ProcessStartInfo(filePath) With {.UseShellExecute = True})
+            StartWithShell(New ProcessStartInfo(filePath) With {.UseShellExecute = True})
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
-    Private Sub deleteListButton_Click(sender As Object, e As EventArgs)
+    Private Sub deleteListButton_Click(sender As Object, e As EventArgs) Handles deleteListButton.Click
         ' Uses CURRENT name, from routerSubfolderPath
         If routerListComboBox.SelectedItem Is Nothing OrElse routerListComboBox.SelectedItem.ToString().StartsWith("(") Then Return
         Dim fileName As String = routerListComboBox.SelectedItem.ToString()
@@ -125,12 +226,12 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub refreshListsButton_Click(sender As Object, e As EventArgs)
+    Private Sub refreshListsButton_Click(sender As Object, e As EventArgs) Handles refreshListsButton.Click, refreshScriptsButton.Click
         LogMessage("Refreshing lists...") : PopulateRouterListsDropdown() : PopulateScriptListDropdown() : LogMessage("Lists refreshed.")
     End Sub
 
 
-    Private Sub createScriptButton_Click(sender As Object, e As EventArgs)
+    Private Sub createScriptButton_Click(sender As Object, e As EventArgs) Handles createScriptButton.Click
         ' Uses NEW name, stores in globalScriptSubfolderPath
         Dim newScriptName As String = InputBox("New global script name (e.g., 'backup.txt'):", "Create Global Script", "")
         If Not String.IsNullOrWhiteSpace(newScriptName) Then
@@ -151,7 +252,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub editScriptButton_Click(sender As Object, e As EventArgs)
+    Private Sub editScriptButton_Click(sender As Object, e As EventArgs) Handles editScriptButton.Click
         ' Uses CURRENT name, from globalScriptSubfolderPath
         If scriptListComboBox.SelectedItem Is Nothing OrElse scriptListComboBox.SelectedItem.ToString().StartsWith("(") Then Return
         Dim filePath As String = Path.Combine(globalScriptSubfolderPath, scriptListComboBox.SelectedItem.ToString())
@@ -159,13 +260,13 @@ Partial Public Class Form1
         If Not File.Exists(filePath) Then MessageBox.Show("File not found.", "Not Found", MessageBoxButtons.OK, MessageBoxIcon.Error) : PopulateScriptListDropdown() : Return
         Try
             ' UseShellExecute must be True to open the script in its associated editor.
-            Process.Start(New ProcessStartInfo(filePath) With {.UseShellExecute = True})
+            StartWithShell(New ProcessStartInfo(filePath) With {.UseShellExecute = True})
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
-    Private Sub deleteScriptButton_Click(sender As Object, e As EventArgs)
+    Private Sub deleteScriptButton_Click(sender As Object, e As EventArgs) Handles deleteScriptButton.Click
         ' Uses CURRENT name, from globalScriptSubfolderPath
         If scriptListComboBox.SelectedItem Is Nothing OrElse scriptListComboBox.SelectedItem.ToString().StartsWith("(") Then Return
         Dim fileName As String = scriptListComboBox.SelectedItem.ToString()
@@ -182,7 +283,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub scriptHelpButton_Click(sender As Object, e As EventArgs)
+    Private Sub scriptHelpButton_Click(sender As Object, e As EventArgs) Handles scriptHelpButton.Click
         ' This help text is fixed literal text, not read from the script parser. Any change to how
         ' scripts are parsed needs a matching edit here.
         Dim helpMessage As New StringBuilder()
@@ -239,7 +340,7 @@ Partial Public Class Form1
         MessageBox.Show(helpMessage.ToString(), "Scripting & AI Help", MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
 
-    Private Sub createOutputSubfolderButton_Click(sender As Object, e As EventArgs)
+    Private Sub createOutputSubfolderButton_Click(sender As Object, e As EventArgs) Handles createOutputSubfolderButton.Click
         Dim newSubfolderName As String = InputBox("New output subfolder name:", "Create Subfolder", "")
         If Not String.IsNullOrWhiteSpace(newSubfolderName) Then
             ' The name is sanitized with different options than list and script names, and no
@@ -261,21 +362,21 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub routerListComboBox_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub routerListComboBox_SelectedIndexChanged(sender As Object, e As EventArgs) Handles routerListComboBox.SelectedIndexChanged
         UpdateListControlsState()
     End Sub
 
 
-    Private Sub scriptListComboBox_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub scriptListComboBox_SelectedIndexChanged(sender As Object, e As EventArgs) Handles scriptListComboBox.SelectedIndexChanged
         UpdateScriptControlsState()
     End Sub
 
-    Private Sub outputSubfolderComboBox_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub outputSubfolderComboBox_SelectedIndexChanged(sender As Object, e As EventArgs) Handles outputSubfolderComboBox.SelectedIndexChanged
         UpdateOutputSubfolderControlsState()
     End Sub
 
     ' --- Buttons for Opening Logs and Responses ---
-    Private Sub showLogsButton_Click(sender As Object, e As EventArgs)
+    Private Sub showLogsButton_Click(sender As Object, e As EventArgs) Handles showLogsButton.Click
         Try
             ' A blank path is rejected before any directory work, so nothing is created from an
             ' empty path.
@@ -291,7 +392,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub showDeviceResponsesButton_Click(sender As Object, e As EventArgs)
+    Private Sub showDeviceResponsesButton_Click(sender As Object, e As EventArgs) Handles showDeviceResponsesButton.Click
         Try
             ' A blank path is rejected before any directory work.
             If String.IsNullOrWhiteSpace(deviceResponsesSubfolderPath) Then
@@ -305,7 +406,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub askAiButton_Click(sender As Object, e As EventArgs)
+    Private Sub askAiButton_Click(sender As Object, e As EventArgs) Handles askAiButton.Click
         Dim selectedScriptContent As String = String.Empty
         ' Placeholder entries carry no file, so the AI window gets empty script content.
         If scriptListComboBox.SelectedItem IsNot Nothing AndAlso Not scriptListComboBox.SelectedItem.ToString().StartsWith("(") Then
@@ -328,7 +429,7 @@ Partial Public Class Form1
         askAiForm.Show(Me) ' Show as a separate window
     End Sub
 
-    Private Sub setApiKeyButton_Click(sender As Object, e As EventArgs)
+    Private Sub setApiKeyButton_Click(sender As Object, e As EventArgs) Handles setApiKeyButton.Click
         Using apiKeyForm As New FormApiKeySetup()
             apiKeyForm.ShowDialog(Me)
             ' After the dialog closes, update the Ask AI button state
@@ -337,7 +438,7 @@ Partial Public Class Form1
         End Using
     End Sub
 
-    Private Sub EtrRecalculationTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub EtrRecalculationTimer_Tick(sender As Object, e As EventArgs) Handles etrRecalculationTimer.Tick
         ' Requiring at least one processed device keeps the per-device division from dividing by
         ' zero. A start time of DateTime.MinValue means no run has started.
         If devicesProcessedCount > 0 AndAlso totalDevicesToProcess > 0 AndAlso processStartTime <> DateTime.MinValue Then
@@ -369,7 +470,7 @@ Partial Public Class Form1
     ''' This timer only displays a value. It takes the last estimate and subtracts the time since it
     ''' was computed, so the label ticks down smoothly between recalculations.
     ''' </summary>
-    Private Sub EtrDisplayTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub EtrDisplayTimer_Tick(sender As Object, e As EventArgs) Handles etrDisplayTimer.Tick
         If etrToolStripLabel IsNot Nothing AndAlso Not etrToolStripLabel.IsDisposed AndAlso etrToolStripLabel.Visible Then
             If totalDevicesToProcess <= 0 OrElse processStartTime = DateTime.MinValue Then
                 etrToolStripLabel.Text = "ETR: --:--:--" : Return
@@ -409,8 +510,7 @@ Partial Public Class Form1
         devicesProcessedCount = 0 : processStartTime = DateTime.MinValue : lastCalculatedEtrValue = TimeSpan.MinValue : timeOfLastEtrRecalculation = DateTime.MinValue
         If overallToolStripProgressBar IsNot Nothing AndAlso Not overallToolStripProgressBar.IsDisposed Then overallToolStripProgressBar.Value = 0 : overallToolStripProgressBar.Visible = False
         If etrToolStripLabel IsNot Nothing AndAlso Not etrToolStripLabel.IsDisposed Then etrToolStripLabel.Text = "ETR: --:--:--" : etrToolStripLabel.Visible = False
-        ' Both timers are stopped here, and nothing in this file restarts them. Starting them is
-        ' left to the caller.
+        ' Both timers are stopped here; StartProgressTracking starts them again for a run.
         If etrRecalculationTimer IsNot Nothing Then etrRecalculationTimer.Stop()
         If etrDisplayTimer IsNot Nothing Then etrDisplayTimer.Stop()
     End Sub
@@ -426,6 +526,7 @@ Partial Public Class Form1
             ' Seeding the recalculation time together with the MaxValue sentinel makes the label
             ' read "Calculating..." until the first real estimate.
             timeOfLastEtrRecalculation = DateTime.Now : lastCalculatedEtrValue = TimeSpan.MaxValue
+            etrRecalculationTimer.Start() : etrDisplayTimer.Start()
         Else
             If overallToolStripProgressBar IsNot Nothing AndAlso Not overallToolStripProgressBar.IsDisposed Then overallToolStripProgressBar.Visible = False
             If etrToolStripLabel IsNot Nothing AndAlso Not etrToolStripLabel.IsDisposed Then etrToolStripLabel.Visible = False
@@ -433,7 +534,7 @@ Partial Public Class Form1
         UpdateProgressBar()
     End Sub
 
-    Private Sub stopButton_Click(sender As Object, e As EventArgs)
+    Private Sub stopButton_Click(sender As Object, e As EventArgs) Handles stopButton.Click
         ' A null source or one already cancelled means there is nothing to stop, so cancellation
         ' is requested at most once.
         If cts IsNot Nothing AndAlso Not cts.IsCancellationRequested Then

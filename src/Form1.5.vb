@@ -90,13 +90,13 @@ Partial Public Class Form1
 
                 Dim xmlContent As String = ""
                 Try
-                    xmlContent = client.DownloadString(UPDATE_XML_URL)
+                    xmlContent = client.DownloadString(My.Settings.UpdateXmlUrl)
 
                     ' Log raw XML content for debugging
-                    LogUpdateMessage($"Raw XML Data Received from {UPDATE_XML_URL}:{vbCrLf}{xmlContent}", False, False)
+                    LogUpdateMessage($"Raw XML Data Received from {My.Settings.UpdateXmlUrl}:{vbCrLf}{xmlContent}", False, False)
 
                 Catch webEx As WebException
-                    LogUpdateMessage($"WebException during DownloadString from {UPDATE_XML_URL}: {webEx.Message}", True, False)
+                    LogUpdateMessage($"WebException during DownloadString from {My.Settings.UpdateXmlUrl}: {webEx.Message}", True, False)
                     If webEx.Response IsNot Nothing Then
                         Try
                             Using reader As New StreamReader(webEx.Response.GetResponseStream())
@@ -108,7 +108,7 @@ Partial Public Class Form1
                     End If
                     Return False
                 Catch ex As Exception
-                    LogUpdateMessage($"Generic Exception during DownloadString from {UPDATE_XML_URL}: {ex.Message}", True, False)
+                    LogUpdateMessage($"Generic Exception during DownloadString from {My.Settings.UpdateXmlUrl}: {ex.Message}", True, False)
                     Return False
                 End Try
 
@@ -243,7 +243,7 @@ Partial Public Class Form1
                                                                             Dim processInfo As New ProcessStartInfo(savePath) With {
                                                                                 .UseShellExecute = True
                                                                             }
-                                                                            Process.Start(processInfo)
+                                                                            StartWithShell(processInfo)
 
                                                                             ' 3. Exit update program
                                                                             Environment.Exit(0)
@@ -308,7 +308,7 @@ Partial Public Class Form1
     End Sub
 
     ' Handles the click event for "Check for Updates..."
-    Private Sub ToolStripMenuItemCheckForUpdates_Click(sender As Object, e As EventArgs)
+    Private Sub ToolStripMenuItemCheckForUpdates_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItemCheckForUpdates.Click
         Dim itemThatWasClicked As ToolStripMenuItem = TryCast(sender, ToolStripMenuItem)
 
         If itemThatWasClicked IsNot Nothing Then

@@ -18,7 +18,7 @@ Partial Public Class Form1
     ''' Handles the click event of the Run button.
     ''' Orchestrates the core SSH concurrent process.
     ''' </summary>
-    Private Async Sub runButton_Click(sender As Object, e As EventArgs)
+    Private Async Sub runButton_Click(sender As Object, e As EventArgs) Handles runButton.Click
         ' Start Process Logic 
         Dim useSubnet As Boolean = (useSubnetCheckBox IsNot Nothing AndAlso useSubnetCheckBox.Checked)
         Dim performPing As Boolean = (pingBeforeSshCheckBox IsNot Nothing AndAlso pingBeforeSshCheckBox.Checked)
@@ -307,6 +307,146 @@ Partial Public Class Form1
             End If
             SetUIEnabledState(True, wasCancelledOverall)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Does one device's whole work before it returns, so the Task.Run that calls it ends with the
+    ''' device. Whatever happens, the device's semaphore slot is released once and the device counted.
+    ''' </summary>
+    Private Sub ProcessDeviceAsync(device As Tuple(Of String, String), instantCommands As List(Of String), credentialsList As List(Of CredentialInfo), targetPortsList As List(Of Integer),
+                                   failedSshDevices As ConcurrentBag(Of Tuple(Of String, String)), failedPingDevices As ConcurrentBag(Of Tuple(Of String, String)), newlyIdentifiedDevices As ConcurrentBag(Of Tuple(Of String, String)),
+                                   performPing As Boolean, numPingAttempts As Integer, performBuildNewList As Boolean,
+                                   currentNameIdentifier As String, runtimeErrorLogFileNameFull As String,
+                                   currentSaveOutputState As Boolean, currentSaveCleanMode As Boolean,
+                                   concurrencySemaphore As SemaphoreSlim, cancellationToken As CancellationToken)
+        Dim ip As String = device.Item1, deviceName As String = device.Item2
+        Try
+            If cancellationToken.IsCancellationRequested Then LogMessage($"[{ip}] Skipped: the run was cancelled.", False, True) : Return
+            If performPing AndAlso Not IsDeviceAlive(ip, PING_TIMEOUT, numPingAttempts) Then failedPingDevices.Add(device) : Return
+
+            ' Each port in turn, and on each port each credential in turn, until one logs in. A port
+            ' that cannot be reached at all is left for the next one.
+            Dim client As SshClient = Nothing, connectedPort As Integer, connectedUser As String = Nothing
+            For Each port As Integer In targetPortsList
+                For Each credential As CredentialInfo In credentialsList
+                    If cancellationToken.IsCancellationRequested Then Return
+                    LogMessage($"[{ip}] Trying SSH on port {port} as '{credential.Username}'...")
+                    Dim attempt As New SshClient(ip, port, credential.Username, credential.Password)
+                    attempt.ConnectionInfo.Timeout = TimeSpan.FromSeconds(10)
+                    Try
+                        attempt.Connect() : client = attempt : connectedPort = port : connectedUser = credential.Username : Exit For
+                    Catch ex As SshAuthenticationException
+                        attempt.Dispose() : LogMessage($"[{ip}] Login failed on port {port} as '{credential.Username}': {ex.Message}", False, True)
+                    Catch ex As Exception
+                        attempt.Dispose() : LogMessage($"[{ip}] Connection failed on port {port}: {ex.Message}", False, True) : Exit For
+                    End Try
+                Next
+                If client IsNot Nothing Then Exit For
+            Next
+            If client Is Nothing Then failedSshDevices.Add(device) : LogMessage($"[{ip}] SSH failed on every port and credential.", True) : Return
+            LogMessage($"[{ip}] Connected on port {connectedPort} as '{connectedUser}'.")
+
+            ' Variables belong to this device alone; an IF block runs or is skipped by the output of
+            ' the command just before it, up to END_IF.
+            Dim variables As New Dictionary(Of String, String)()
+            Dim lastOutput As String = String.Empty, skipBlock As Boolean = False
+            Dim rawOutput As New StringBuilder(), savedOutput As New StringBuilder()
+            If Not currentSaveCleanMode Then savedOutput.AppendLine($"# Device: {deviceName} ({ip}) - Port: {connectedPort} - User: {connectedUser} - {DateTime.Now:yyyy-MM-dd HH:mm:ss}")
+            Using client
+                For Each scriptLine As String In instantCommands
+                    If cancellationToken.IsCancellationRequested Then LogMessage($"[{ip}] Script stopped: the run was cancelled.", False, True) : Exit For
+                    Dim line As String = scriptLine.Trim()
+                    If line = "" OrElse line.StartsWith("#") Then Continue For
+                    If line.StartsWith("IF_LAST_OUTPUT_", StringComparison.OrdinalIgnoreCase) OrElse line.Equals("END_IF", StringComparison.OrdinalIgnoreCase) Then
+                        Dim keyword As String = Nothing, expectedValue As String = Nothing
+                        If ParseIfCommand(line, keyword, expectedValue) Then
+                            If keyword = "END_IF" Then
+                                skipBlock = False
+                            ElseIf keyword = "IF_LAST_OUTPUT_CONTAINS" Then
+                                skipBlock = Not lastOutput.Contains(expectedValue)
+                            Else
+                                skipBlock = Not String.Equals(lastOutput.Trim(), expectedValue, StringComparison.Ordinal)
+                            End If
+                            LogMessage($"[{ip}] {keyword} ""{expectedValue}"": {If(skipBlock, "block skipped", "block runs")}")
+                        End If
+                        Continue For
+                    End If
+                    If skipBlock Then Continue For
+                    Dim varMatch = varDeclarationRegex.Match(line)
+                    If varMatch.Success Then variables(varMatch.Groups(1).Value) = varMatch.Groups(2).Value : Continue For
+                    Dim commandText As String = varSubstitutionRegex.Replace(line, Function(m)
+                                                                                         Dim value As String = Nothing
+                                                                                         If variables.TryGetValue(m.Groups(1).Value, value) Then Return value
+                                                                                         LogMessage($"[{ip}] Variable '{m.Groups(1).Value}' is not declared; replaced with an empty string.", False, True)
+                                                                                         Return String.Empty
+                                                                                     End Function)
+                    LogMessage($"[{ip}] > {commandText}")
+                    Dim commandTime As DateTime = DateTime.Now
+                    Try
+                        Using command As SshCommand = client.RunCommand(commandText)
+                            lastOutput = command.Result
+                            If command.ExitStatus <> 0 Then AppendToRuntimeLog(runtimeErrorLogFileNameFull, $"{ip} ({deviceName}) '{commandText}' exited with status {command.ExitStatus}: {command.Error.Trim()}")
+                        End Using
+                    Catch ex As Exception
+                        lastOutput = ex.Message
+                        AppendToRuntimeLog(runtimeErrorLogFileNameFull, $"{ip} ({deviceName}) '{commandText}' failed: {ex.Message}")
+                    End Try
+                    LogMessage($"[{ip}] < {Left(lastOutput.Trim(), 200)}")
+                    rawOutput.Append(lastOutput)
+                    If Not currentSaveCleanMode Then savedOutput.AppendLine($"--- [{commandTime:yyyy-MM-dd HH:mm:ss}] {commandText} ---")
+                    savedOutput.Append(lastOutput)
+                Next
+                client.Disconnect()
+            End Using
+
+            If currentSaveOutputState Then
+                ' The root entry of the output box stands for the profile's device-responses folder.
+                Dim outputFolder As String = deviceResponsesSubfolderPath
+                Dim selectedSubfolder As Object = Me.Invoke(New Func(Of Object)(Function() outputSubfolderComboBox.SelectedItem))
+                If selectedSubfolder IsNot Nothing AndAlso selectedSubfolder.ToString() <> ROOT_OUTPUT_FOLDER_DISPLAY_TEXT Then outputFolder = Path.Combine(outputFolder, selectedSubfolder.ToString())
+                EnsureDirectoryExists(outputFolder, "Output folder")
+                Dim outputFile As String = Path.Combine(outputFolder, SanitizeFilename($"{deviceName}_{ip}", False, False) & ".txt")
+                File.WriteAllText(outputFile, savedOutput.ToString())
+                LogMessage($"[{ip}] Output saved to '{outputFile}'.")
+            End If
+
+            If performBuildNewList Then
+                ' The name is the text after the identifier on the first output line that holds it.
+                Dim nameLine As String = rawOutput.ToString().Split({vbCrLf, vbLf}, StringSplitOptions.None).FirstOrDefault(Function(l) l.Contains(currentNameIdentifier))
+                If nameLine IsNot Nothing Then
+                    Dim foundName As String = nameLine.Substring(nameLine.IndexOf(currentNameIdentifier, StringComparison.Ordinal) + currentNameIdentifier.Length).Trim()
+                    newlyIdentifiedDevices.Add(Tuple.Create(ip, foundName)) : LogMessage($"[{ip}] Name identified: '{foundName}'.")
+                Else
+                    LogMessage($"[{ip}] Name identifier '{currentNameIdentifier}' not found in the output.", False, True)
+                End If
+            End If
+        Catch ex As Exception
+            LogMessage($"[{ip}] Error: {ex.Message}", True)
+        Finally
+            concurrencySemaphore.Release()
+            Interlocked.Increment(devicesProcessedCount)
+            Try
+                Me.Invoke(New Action(AddressOf UpdateOverallProgressSafe))
+            Catch ex As Exception
+            End Try
+        End Try
+    End Sub
+
+    Private Async Sub testScriptSingleDeviceButton_Click(sender As Object, e As EventArgs) Handles testScriptSingleDeviceButton.Click
+        Dim deviceIp As String = InputBox("IP address of the device to test the selected script on:", "Test Script on One Device", "").Trim()
+        If deviceIp = "" Then Return
+        If Not System.Net.IPAddress.TryParse(deviceIp, Nothing) Then MessageBox.Show(Me, $"'{deviceIp}' is not a valid IP address.", "Invalid IP", MessageBoxButtons.OK, MessageBoxIcon.Warning) : Return
+        Dim commands As List(Of String) = ReadScriptCommands(Path.Combine(globalScriptSubfolderPath, scriptListComboBox.SelectedItem.ToString()))
+        Dim credentialsList As List(Of CredentialInfo) = savedCredentials.ToList(), ports As List(Of Integer) = ParsePortString(portsTextBox.Text)
+        Dim performPing As Boolean = pingBeforeSshCheckBox.Checked, numPingAttempts As Integer = Convert.ToInt32(pingAttemptsNumericUpDown.Value)
+        Dim runtimeLog As String = Path.Combine(logsSubfolderPath, $"runtime-{DateTime.Now:yyyy-MM-dd_HH-mm-ss}.log")
+        Dim failedSsh As New ConcurrentBag(Of Tuple(Of String, String)), failedPing As New ConcurrentBag(Of Tuple(Of String, String))
+        LogMessage($"--- Testing script '{scriptListComboBox.SelectedItem}' on {deviceIp} ---")
+        testScriptSingleDeviceButton.Enabled = False
+        Await Task.Run(Sub() ProcessDeviceAsync(Tuple.Create(deviceIp, deviceIp), commands, credentialsList, ports, failedSsh, failedPing, New ConcurrentBag(Of Tuple(Of String, String)),
+                                                performPing, numPingAttempts, False, String.Empty, runtimeLog, False, False, New SemaphoreSlim(0, 1), CancellationToken.None))
+        LogMessage($"--- Test on {deviceIp} finished: {If(failedPing.Any(), "no answer to ping", If(failedSsh.Any(), "SSH failed on every port and credential", "script run, results above"))} ---")
+        UpdateScriptControlsState()
     End Sub
 
 End Class

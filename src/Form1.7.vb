@@ -3,7 +3,7 @@ Imports renci.sshnet
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Sub RunUpdateCheckForStartup(sender As Object, e As EventArgs)
+    Private Sub RunUpdateCheckForStartup(sender As Object, e As EventArgs) Handles Me.Shown
         CheckForApplicationUpdates()
     End Sub
 

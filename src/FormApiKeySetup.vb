@@ -46,7 +46,7 @@ Public Class FormApiKeySetup
             getApiKeyLinkLabel.LinkVisited = True
             ' UseShellExecute must be True on .NET 8 to open a URL in the default browser;
             ' otherwise the start fails.
-            System.Diagnostics.Process.Start(webSite)
+            Form1.StartWithShell(webSite)
         Catch ex As Exception
             'In case of error during the process display this error message with some text based on the exception by appending it to an error message
             Dim linkError As String = "Unable to open link that was clicked." + vbCrLf + ex.Message

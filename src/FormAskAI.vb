@@ -171,7 +171,7 @@ Public Class FormAskAI
 
         Try
             Using client As New HttpClient()
-                Dim requestUrl As String = $"https://generativelanguage.googleapis.com/v1beta/models?key={apiKey}"
+                Dim requestUrl As String = $"{My.Settings.GeminiApiBaseUrl}models?key={apiKey}"
                 Dim response As HttpResponseMessage = Await client.GetAsync(requestUrl)
                 ' Removes "Loading models..." before results or error placeholders are added.
                 Me.modelComboBox.Items.Clear()
@@ -342,7 +342,7 @@ Public Class FormAskAI
 
         Try
             Using client As New HttpClient()
-                Dim requestUrl As String = $"https://generativelanguage.googleapis.com/v1beta/{apiModelName}:generateContent?key={apiKey}"
+                Dim requestUrl As String = $"{My.Settings.GeminiApiBaseUrl}{apiModelName}:generateContent?key={apiKey}"
                 ' The anonymous type serializes with the property names as written:
                 ' {"contents":[{"parts":[{"text":...}]}]}.
                 Dim requestPayload = New With {
@@ -374,7 +374,7 @@ Public Class FormAskAI
                     Dim errorContent As String = Await response.Content.ReadAsStringAsync()
                     ' HTTP 429 gets a longer explanation. Other errors show the status, reason and
                     ' body.
-                    If response.StatusCode = System.Net.HttpStatusCode.TooManyRequests Then
+                    If CInt(response.StatusCode) = 429 Then
                         Me.aiResponseRichTextBox.Text = $"Error: {response.StatusCode} - Too Many Requests." & vbCrLf &
                                                         "You may have exceeded your API usage quota for the selected model or your project." & vbCrLf &
                                                         "Please check your Google AI/Cloud console for quota details and billing." & vbCrLf &
