@@ -262,7 +262,7 @@ Partial Public Class Form1
         End If
         addCredentialButton.Text = If(credentialsListBox.SelectedItem IsNot Nothing, "Add as New", "Add Credential")
         removeCredentialButton.Enabled = savedCredentials.Any() AndAlso credentialsListBox.SelectedItem IsNot Nothing
-        UpdateRunButtonState() ' Check run button state
+        UpdateScriptControlsState() ' The Test button needs a credential too; this also checks the run button
     End Sub
 
     ''' <summary>

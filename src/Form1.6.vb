@@ -168,7 +168,7 @@ Partial Public Class Form1
         ' This is the single abort point for both device sources, because the earlier failures
         ' only clear the list. It runs after cts is created, so it also disposes and clears cts
         ' and re-enables the UI.
-        If instantIPsToProcess Is Nothing OrElse instantIPsToProcess.Count = 0 OrElse instantCommands Is Nothing OrElse instantCommands.Count = 0 Then LogMessage($"CRITICAL ERROR: Failed to obtain a valid router/IP list or script commands. Aborting operation.", False, False) : SetUIEnabledState(True, False) : cts?.Dispose() : cts = Nothing : Return
+        If instantIPsToProcess Is Nothing OrElse instantIPsToProcess.Count = 0 OrElse instantCommands Is Nothing OrElse instantCommands.Count = 0 Then LogMessage($"CRITICAL ERROR: Failed to obtain a valid router/IP list or script commands. Aborting operation.", False, False) : cts?.Dispose() : cts = Nothing : SetUIEnabledState(True, False) : Return
 
         ' The script line count includes comment and logic lines, not just commands sent to
         ' devices.
@@ -292,7 +292,7 @@ Partial Public Class Form1
         Finally
             ' The cancellation state is read before the source is disposed and the field is
             ' cleared.
-            Dim wasCancelledOverall As Boolean = If(cts IsNot Nothing, cts.IsCancellationRequested, False) : cts?.Dispose() : cts = Nothing : ResetProgress()
+            Dim wasCancelledOverall As Boolean = If(cts IsNot Nothing, cts.IsCancellationRequested, False) : cts?.Dispose() : cts = Nothing
             ' Invoke throws when the control has no handle, so the update is skipped in that case.
             If statusStrip IsNot Nothing AndAlso statusStrip.IsHandleCreated Then statusStrip.Invoke(New Action(Sub() toolStripStatusLabel.Text = "Global Progress: Idle"))
 
@@ -305,7 +305,8 @@ Partial Public Class Form1
             Else
                 LogMessage("--- SSH Process Finished (some devices may not have been processed if counts mismatch or due to early exit) ---", False, False)
             End If
-            SetUIEnabledState(True, wasCancelledOverall)
+            ' The progress is reset only after the counts above have been compared.
+            ResetProgress() : SetUIEnabledState(True, wasCancelledOverall)
         End Try
     End Sub
 
@@ -362,12 +363,10 @@ Partial Public Class Form1
                         If ParseIfCommand(line, keyword, expectedValue) Then
                             If keyword = "END_IF" Then
                                 skipBlock = False
-                            ElseIf keyword = "IF_LAST_OUTPUT_CONTAINS" Then
-                                skipBlock = Not lastOutput.Contains(expectedValue)
                             Else
-                                skipBlock = Not String.Equals(lastOutput.Trim(), expectedValue, StringComparison.Ordinal)
+                                skipBlock = Not If(keyword = "IF_LAST_OUTPUT_CONTAINS", lastOutput.Contains(expectedValue), String.Equals(lastOutput.Trim(), expectedValue, StringComparison.Ordinal))
+                                LogMessage($"[{ip}] {keyword} ""{expectedValue}"": {If(skipBlock, "block skipped", "block runs")}")
                             End If
-                            LogMessage($"[{ip}] {keyword} ""{expectedValue}"": {If(skipBlock, "block skipped", "block runs")}")
                         End If
                         Continue For
                     End If
