@@ -98,7 +98,9 @@ Friend NotInheritable Class DialogAnswers
     Private Sub poll_Tick(sender As Object, e As EventArgs) Handles poll.Tick
         If pending.Count = 0 Then Return
         Dim dialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.Text = pending.Peek().Item1)
-        If dialog IsNot Nothing Then pending.Dequeue().Item2.Invoke(dialog)
+        ' Answered from the message loop rather than inside this tick, so a dialog that the answer
+        ' opens in turn is answered too.
+        If dialog IsNot Nothing Then dialog.BeginInvoke(pending.Dequeue().Item2, dialog)
     End Sub
 
     ''' <summary>
