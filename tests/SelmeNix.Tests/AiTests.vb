@@ -75,7 +75,7 @@ Public Class AiTests
     End Sub
 
     <Fact>
-    Public Sub AskAiShowsTheErrorOfARefusedKey()
+    Public Sub AskAiShowsTheErrorOfARefusedKeyAndAsksNothingWithoutOne()
         Using app As New TestApp(Sub(a) a.WriteFile("scripts/show.txt", Script))
             Ui.Run(Sub()
                        Dim askAi = OpenAskAi(app, "wrong-key")
@@ -84,6 +84,15 @@ Public Class AiTests
                        Assert.Contains("Failed to load AI models", askAi.aiResponseRichTextBox.Text)
                        Assert.Contains("API key not valid", askAi.aiResponseRichTextBox.Text)
                        Assert.Contains("[AI FORM] Error loading AI Models: BadRequest", app.Log)
+                       askAi.Close()
+
+                       ' Without a key nothing is asked of the service.
+                       TestApp.Settings.UserGeminiApiKey = ""
+                       Using noKey As New FormAskAI(Script)
+                           noKey.Show(app.Form)
+                           Assert.Equal({"(API Key not set)"}, TestApp.Texts(noKey.modelComboBox.Items))
+                           Assert.False(noKey.submitQuestionButton.Enabled)
+                       End Using
                    End Sub)
         End Using
     End Sub
