@@ -3,7 +3,7 @@ Imports renci.sshnet
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Sub RunUpdateCheckForStartup(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub RunUpdateCheckForStartup(sender As Object, e As EventArgs) Handles MyBase.Shown
         CheckForApplicationUpdates()
     End Sub
 

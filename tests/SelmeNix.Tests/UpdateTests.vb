@@ -89,4 +89,42 @@ Public Class UpdateTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CancelStopsTheDownloadAndDeletesThePartFile()
+        Using app As New TestApp(), sendRest As New ManualResetEventSlim(), listener As New HttpListener()
+            Dim savePath As String = Path.Combine(app.Folder, "setup.exe")
+            ' Sends a part of the installer, then the rest only once Cancel has been clicked.
+            listener.Prefixes.Add("http://127.0.0.1:8779/")
+            listener.Start()
+            Dim server = Tasks.Task.Run(Sub()
+                                            Dim context = listener.GetContext()
+                                            Dim body(999999) As Byte
+                                            context.Response.ContentLength64 = body.Length
+                                            context.Response.OutputStream.Write(body, 0, 65536)
+                                            context.Response.OutputStream.Flush()
+                                            sendRest.Wait(TimeSpan.FromSeconds(30))
+                                            Try
+                                                context.Response.OutputStream.Write(body, 65536, body.Length - 65536)
+                                                context.Response.Close()
+                                            Catch ex As Exception
+                                            End Try
+                                        End Sub)
+            Ui.Run(Sub()
+                       Form1.DownloadUrlFromServer = "http://127.0.0.1:8779/setup.exe"
+                       Using answers As New DialogAnswers("Save Update Installer|Save|" & savePath)
+                           answers.Add("Downloading Update", Sub(dialog)
+                                                                 Ui.WaitFor(Function() CType(dialog, FormUpdateProgress).downloadProgressBar.Value > 0)
+                                                                 Assert.True(File.Exists(savePath))
+                                                                 DialogAnswers.Click(dialog, "Cancel")
+                                                                 sendRest.Set()
+                                                             End Sub)
+                           app.Form.DownloadAndInstallUpdate(app.Form)
+                       End Using
+                       Ui.WaitFor(Function() app.Log.Contains("Cleaned up temporary file: " & savePath))
+                       Assert.False(File.Exists(savePath))
+                   End Sub)
+            server.Wait()
+        End Using
+    End Sub
+
 End Class
