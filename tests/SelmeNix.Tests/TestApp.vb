@@ -143,9 +143,6 @@ Friend NotInheritable Class TestApp
         Environment.SetEnvironmentVariable("SHELL_STANDIN_LOG", ShellLog)
         Ui.Run(Sub()
                    Settings.Reset()
-                   ' Nothing listens on port 9, so the check at start fails at once.
-                   Settings("UpdateXmlUrl") = "http://127.0.0.1:9/update.xml"
-                   Settings("GeminiApiBaseUrl") = AiBaseUrl
                End Sub)
         prepare?.Invoke(Me)
         Start()
@@ -203,6 +200,10 @@ Friend NotInheritable Class TestApp
 
     Private Sub Start()
         Ui.Run(Sub()
+                   ' The services are the stand-ins; nothing listens on port 9, so the check at start
+                   ' fails at once.
+                   Settings("UpdateXmlUrl") = "http://127.0.0.1:9/update.xml"
+                   Settings("GeminiApiBaseUrl") = AiBaseUrl
                    Form = New Form1()
                    Form.Show()
                    Ui.WaitFor(Function() Log.Contains("[Updater] Application is up-to-date or update check failed"))
@@ -217,8 +218,6 @@ Friend NotInheritable Class TestApp
                    Form.Close()
                    Form.Dispose()
                    Settings.Reload()
-                   Settings("UpdateXmlUrl") = "http://127.0.0.1:9/update.xml"
-                   Settings("GeminiApiBaseUrl") = AiBaseUrl
                End Sub)
         Start()
     End Sub
