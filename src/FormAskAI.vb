@@ -101,9 +101,8 @@ Public Class FormAskAI
             copyScriptButton.Enabled = True
         End If
 
-        ' normalFont belongs to the control and must not be disposed here; only the Consolas font
-        ' is created in this method.
-        scriptFont.Dispose() ' Dispose only the temporary script font
+        ' Neither font is disposed here: normalFont belongs to the control, and the box keeps
+        ' scriptFont for the block's lines and draws with it whenever it paints.
     End Sub
 
     Private Sub copyScriptButton_Click(sender As Object, e As EventArgs) Handles copyScriptButton.Click

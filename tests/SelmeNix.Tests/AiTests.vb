@@ -63,6 +63,9 @@ Public Class AiTests
                        askAi.userQuestionTextBox.Text = "add a ping"
                        askAi.submitQuestionButton.PerformClick()
                        Ui.WaitFor(Function() askAi.submitQuestionButton.Enabled)
+                       ' The answer, its block in the script font, paints; a failed paint would end the program.
+                       askAi.aiResponseRichTextBox.Refresh()
+                       Assert.True(askAi.Visible)
                        Assert.Contains("You asked: How can I make the script do the following: 'add a ping'", askAi.aiResponseRichTextBox.Text)
                        Assert.Equal("stand-in-chat", TestApp.Settings.UserSelectedGeminiModel)
                        Assert.True(askAi.copyScriptButton.Enabled)
