@@ -216,7 +216,7 @@ Partial Public Class Form1
                                                                 End Using
                                                             End Using
                                                         Catch ex As Exception
-                                                            MessageBox.Show($"Update Error: {ex}")
+                                                            Throw ' RunWorkerCompleted reports it through bwE.Error
                                                         End Try
                                                     End Sub
 

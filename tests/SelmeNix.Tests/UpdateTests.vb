@@ -82,6 +82,13 @@ Public Class UpdateTests
                            Using client As New WebClient()
                                Assert.Equal(client.DownloadData(Form1.DownloadUrlFromServer), File.ReadAllBytes(savePath))
                            End Using
+
+                           ' A download that fails is reported as an error, and no installer is started.
+                           Form1.DownloadUrlFromServer &= ".missing"
+                           Using New DialogAnswers("Save Update Installer|Save|" & savePath & ".missing", "Update Error|OK", "Downloading Update|Cancel")
+                               app.Form.DownloadAndInstallUpdate(app.Form)
+                           End Using
+                           Assert.False(File.Exists(savePath & ".missing"))
                        End Sub)
             Finally
                 Environment.SetEnvironmentVariable("PATH", searchPath)
