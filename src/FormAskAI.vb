@@ -54,10 +54,9 @@ Public Class FormAskAI
         Dim scriptBlockBackColor As Color = Color.FromArgb(240, 240, 240)
 
         For Each line As String In lines
-            ' Only a line that is exactly three backticks, ignoring surrounding spaces, opens or
-            ' closes a block. A fence with a language tag such as ```bash is shown as normal text
-            ' and never toggles.
-            If line.Trim() = "```" Then
+            ' A line that starts with three backticks, ignoring surrounding spaces, opens or closes
+            ' a block, so an opening fence may carry a language tag such as ```bash.
+            If line.Trim().StartsWith("```") Then
                 inScriptBlock = Not inScriptBlock
                 ' Only a closing fence with content saves a block, so an empty block is discarded
                 ' and later blocks never replace the first one.
@@ -321,8 +320,8 @@ Public Class FormAskAI
         promptBuilder.AppendLine("- END_IF closes a conditional block.")
         promptBuilder.AppendLine("- No nested IF statements are supported.")
         promptBuilder.AppendLine()
-        ' The bare ``` fences asked for here are the only form the formatter recognises as a
-        ' script block.
+        ' The formatter takes the ``` fences asked for here as a script block, also when the
+        ' answer adds a language tag to the opening one.
         promptBuilder.AppendLine("When providing script examples, please enclose them in triple backticks (```) like this:")
         promptBuilder.AppendLine("```")
         promptBuilder.AppendLine("# example command 1")

@@ -4,6 +4,7 @@
 '   POST models/NAME:generateContent?key=KEY  an answer made from the prompt: the user's question
 '                                             restated, and the script lines found between the
 '                                             prompt's SCRIPT START and SCRIPT END markers, fenced
+'                                             (```bash ... ```)
 ' Any key but the one it is started with is refused with an error status.
 '   AiService --port 8772 --key KEY
 Imports System.Net
@@ -56,7 +57,8 @@ Module Program
     End Sub
 
     ''' <summary>
-    ''' Restates the question and returns the prompt's script inside a ``` fence.
+    ''' Restates the question and returns the prompt's script fenced, the opening fence tagged
+    ''' with a language as models often write it.
     ''' </summary>
     Private Function AnswerFrom(prompt As String) As String
         Dim lines As String() = prompt.Replace(vbCrLf, vbLf).Split(vbLf)
@@ -67,7 +69,7 @@ Module Program
         Dim answer As New StringBuilder()
         answer.AppendLine($"You asked: {If(question?.Substring("The user's question is:".Length).Trim(), "(no question found)")}")
         answer.AppendLine("Here is the script you sent, to build on:")
-        answer.AppendLine("```")
+        answer.AppendLine("```bash")
         For Each line In script.Where(Function(l) l.Trim() <> "")
             answer.AppendLine(line)
         Next
