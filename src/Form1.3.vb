@@ -430,15 +430,13 @@ Partial Public Class Form1
             LogMessage($"Error loading LastCleanOutputState: {ex.Message}. Using default.", False, True)
         End Try
 
-        ' *** SAVE last selected subfolder ***
-        If outputSubfolderComboBox IsNot Nothing AndAlso outputSubfolderComboBox.SelectedItem IsNot Nothing Then
-            ' This writes the setting instead of reading it. If the combo has no selection at that
-            ' moment, the stored subfolder is cleared.
-            My.Settings.LastOutputSubfolder = outputSubfolderComboBox.SelectedItem.ToString()
-            LogMessage($"Saved LastOutputSubfolder: '{My.Settings.LastOutputSubfolder}'", False, False)
+        ' *** LOAD last selected subfolder ***
+        ' The setting is only read here; a subfolder the profile does not hold leaves the selection.
+        If outputSubfolderComboBox IsNot Nothing AndAlso outputSubfolderComboBox.Items.Contains(My.Settings.LastOutputSubfolder) Then
+            outputSubfolderComboBox.SelectedItem = My.Settings.LastOutputSubfolder
+            LogMessage($"Loaded LastOutputSubfolder: '{My.Settings.LastOutputSubfolder}'", False, False)
         Else
-            My.Settings.LastOutputSubfolder = String.Empty
-            LogMessage("Saved LastOutputSubfolder: (empty)", False, False)
+            LogMessage($"LastOutputSubfolder '{My.Settings.LastOutputSubfolder}' not found. Using default.", False, False)
         End If
 
         LogMessage("Application settings loading finished.", False, False)
