@@ -466,8 +466,8 @@ Partial Public Class Form1
         passwordTextBox.Clear()
         PopulateCredentialsListBox() ' Refresh UI from in-memory list
 
-        ' Select the newly added item
-        Dim addedCredential = credentialsListBox.Items.Cast(Of CredentialInfo)().FirstOrDefault(Function(c) c.Username = newCredential.Username) ' Find by username
+        ' Select the newly added item, the last one with its username
+        Dim addedCredential = credentialsListBox.Items.Cast(Of CredentialInfo)().LastOrDefault(Function(c) c.Username = newCredential.Username) ' Find by username
         If addedCredential IsNot Nothing Then
             credentialsListBox.SelectedItem = addedCredential
         End If
