@@ -491,7 +491,8 @@ Partial Public Class Form1
             Dim estimatedRemainingTime As TimeSpan = lastCalculatedEtrValue - timeSinceLastRecalc
             ' Clamping at zero keeps an overdue estimate from going negative.
             If estimatedRemainingTime < TimeSpan.Zero Then estimatedRemainingTime = TimeSpan.Zero
-            etrToolStripLabel.Text = $"ETR: {estimatedRemainingTime:hh\:mm\:ss}"
+            ' The hours are counted in full, so an estimate past a day is not cut to its last day.
+            etrToolStripLabel.Text = $"ETR: {Math.Floor(estimatedRemainingTime.TotalHours):00}:{estimatedRemainingTime:mm\:ss}"
         End If
     End Sub
 
