@@ -28,7 +28,8 @@ start_standins() {
   dotnet stubs/AiService/bin/Debug/net10.0/AiService.dll --port 8772 --key "$4" > "$work/ai-service.log" &
   pids+=($!)
   stubs/ssh-device.sh start || return 1
-  for port in 8771 8772; do
-    for _ in $(seq 100); do (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null && break; sleep 0.1; done
+  # Each says so once it listens; a connection made while .NET's HttpListener starts can crash it.
+  for log in update-server.log ai-service.log; do
+    for _ in $(seq 100); do grep -q "stand-in on" "$work/$log" 2>/dev/null && break; sleep 0.1; done
   done
 }
