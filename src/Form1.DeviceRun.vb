@@ -119,24 +119,24 @@ Partial Public Class Form1
         ' A new source is made for each run and kept in the cts field so the run can be cancelled
         ' from outside this method. It is disposed and cleared in Finally and at the early abort.
         cts = New CancellationTokenSource() : Dim cancellationToken = cts.Token
-        EnsureDirectoryExists(logsSubfolderPath, LOGS_SUBFOLDER_NAME_CONST)
+        EnsureDirectoryExists(logsSubfolderPath, LOGS_SUBFOLDER_NAME)
         ' The name is stamped to the second, so two runs started in the same second write to the
         ' same runtime log.
         Dim runtimeErrorLogFileNameFull As String = Path.Combine(logsSubfolderPath, $"runtime-{DateTime.Now:yyyy-MM-dd_HH-mm-ss}.log")
         LogMessage($"Runtime command errors will be logged to: {Path.GetFileName(runtimeErrorLogFileNameFull)} (in profile's logs folder)", False, False)
 
         ' Concurrent [Instant IP/Subnet Processing Logic]
-        Dim instantIPsToProcess As List(Of Tuple(Of String, String)) = Nothing : Dim sourceListForNewList As String = "N/A (Subnet Mode)"
+        Dim devicesToProcess As List(Of Tuple(Of String, String)) = Nothing : Dim sourceListForNewList As String = "N/A (Subnet Mode)"
         If useSubnet Then
             LogMessage($"Attempting to generate IPs from subnet input: {subnetTextBox.Text}", False, False)
-            instantIPsToProcess = ParseAndGenerateIPsFromSubnetInput(subnetTextBox.Text)
-            If instantIPsToProcess IsNot Nothing AndAlso instantIPsToProcess.Count > 0 Then
-                LogMessage($"Successfully generated {instantIPsToProcess.Count} IP(s) from subnet input.", False, False)
+            devicesToProcess = ParseAndGenerateIPsFromSubnetInput(subnetTextBox.Text)
+            If devicesToProcess IsNot Nothing AndAlso devicesToProcess.Count > 0 Then
+                LogMessage($"Successfully generated {devicesToProcess.Count} IP(s) from subnet input.", False, False)
             Else
                 ' The method does not return here. A Nothing list is caught by the combined check
                 ' after the script commands are read.
                 LogMessage("CRITICAL ERROR: Failed to generate any IPs from subnet input, input was invalid, or user cancelled due to large CIDR. Aborting.", False, False)
-                instantIPsToProcess = Nothing
+                devicesToProcess = Nothing
             End If
         End If
         Dim routerListSelectedFileName As String = Nothing
@@ -152,28 +152,28 @@ Partial Public Class Form1
                 fullRouterListPath = Path.Combine(routerSubfolderPath, routerListSelectedFileName)
                 sourceListForNewList = Path.GetFileName(fullRouterListPath)
                 LogMessage($"Attempting to read IPs from CSV: {sourceListForNewList} (from profile's router folder)", False, False)
-                instantIPsToProcess = ReadRouterInfoList(fullRouterListPath)
-                If instantIPsToProcess IsNot Nothing AndAlso instantIPsToProcess.Count > 0 Then
-                    LogMessage($"Successfully read {instantIPsToProcess.Count} IP(s) from CSV.", False, False)
+                devicesToProcess = ReadRouterInfoList(fullRouterListPath)
+                If devicesToProcess IsNot Nothing AndAlso devicesToProcess.Count > 0 Then
+                    LogMessage($"Successfully read {devicesToProcess.Count} IP(s) from CSV.", False, False)
                 Else
                     LogMessage($"CRITICAL ERROR: Failed to read any IPs from CSV '{sourceListForNewList}' or file was empty/invalid. Aborting.", False, False)
-                    instantIPsToProcess = Nothing
+                    devicesToProcess = Nothing
                 End If
             End If
         End If
 
         ' Load Commands and Validate
-        Dim instantCommands As List(Of String) = ReadScriptCommands(fullPathToScriptFile)
+        Dim scriptCommands As List(Of String) = ReadScriptCommands(fullPathToScriptFile)
 
         ' This is the single abort point for both device sources, because the earlier failures
         ' only clear the list. It runs after cts is created, so it also disposes and clears cts
         ' and re-enables the UI.
-        If instantIPsToProcess Is Nothing OrElse instantIPsToProcess.Count = 0 OrElse instantCommands Is Nothing OrElse instantCommands.Count = 0 Then LogMessage($"CRITICAL ERROR: Failed to obtain a valid router/IP list or script commands. Aborting operation.", False, False) : cts?.Dispose() : cts = Nothing : SetUIEnabledState(True, False) : Return
+        If devicesToProcess Is Nothing OrElse devicesToProcess.Count = 0 OrElse scriptCommands Is Nothing OrElse scriptCommands.Count = 0 Then LogMessage($"CRITICAL ERROR: Failed to obtain a valid router/IP list or script commands. Aborting operation.", False, False) : cts?.Dispose() : cts = Nothing : SetUIEnabledState(True, False) : Return
 
         ' The script line count includes comment and logic lines, not just commands sent to
         ' devices.
-        LogMessage($"Loaded {instantIPsToProcess.Count} target devices, {instantCommands.Count} script lines (incl. comments/logic), {credentialsList.Count} credentials.", False, False)
-        StartProgressTracking(instantIPsToProcess.Count) : LogMessage("---", False, False)
+        LogMessage($"Loaded {devicesToProcess.Count} target devices, {scriptCommands.Count} script lines (incl. comments/logic), {credentialsList.Count} credentials.", False, False)
+        StartProgressTracking(devicesToProcess.Count) : LogMessage("---", False, False)
 
         ' Initialize Components and Start Tasks 
         Dim failedSshDevices As New ConcurrentBag(Of Tuple(Of String, String)) : Dim failedPingDevices As New ConcurrentBag(Of Tuple(Of String, String)) : Dim newlyIdentifiedDevices As New ConcurrentBag(Of Tuple(Of String, String))
@@ -182,23 +182,23 @@ Partial Public Class Form1
 
         Try
             ' Create Tasks
-            For Each device As Tuple(Of String, String) In instantIPsToProcess
+            For Each device As Tuple(Of String, String) In devicesToProcess
                 If cancellationToken.IsCancellationRequested Then Exit For
                 ' Each device takes a semaphore slot before its task starts, so at most
                 ' concurrencyLimit devices run at once. The semaphore is handed to
-                ' ProcessDeviceAsync, which must release the slot; otherwise this loop blocks for
+                ' ProcessDevice, which must release the slot; otherwise this loop blocks for
                 ' good after concurrencyLimit devices. If cancelled while waiting, this throws
                 ' OperationCanceledException, and tasks already started are not awaited.
                 Await concurrencySemaphore.WaitAsync(cancellationToken)
                 ' Passing the token to Task.Run means a task cancelled before it starts never
                 ' runs. Task.WhenAll then throws TaskCanceledException, which the
                 ' OperationCanceledException handler below catches.
-                tasks.Add(Task.Run(Sub() ProcessDeviceAsync(device, instantCommands, credentialsList, targetPortsList,
-                                                        failedSshDevices, failedPingDevices, newlyIdentifiedDevices,
-                                                        performPing, numPingAttempts, performBuildNewList,
-                                                        currentNameIdentifier, runtimeErrorLogFileNameFull,
-                                                        currentSaveOutputState, currentSaveCleanMode,
-                                                        concurrencySemaphore, cancellationToken), cancellationToken))
+                tasks.Add(Task.Run(Sub() ProcessDevice(device, scriptCommands, credentialsList, targetPortsList,
+                                                       failedSshDevices, failedPingDevices, newlyIdentifiedDevices,
+                                                       performPing, numPingAttempts, performBuildNewList,
+                                                       currentNameIdentifier, runtimeErrorLogFileNameFull,
+                                                       currentSaveOutputState, currentSaveCleanMode,
+                                                       concurrencySemaphore, cancellationToken), cancellationToken))
             Next
 
             ' The bags are read only after every started task has finished. An exception thrown
@@ -314,12 +314,12 @@ Partial Public Class Form1
     ''' Does one device's whole work before it returns, so the Task.Run that calls it ends with the
     ''' device. Whatever happens, the device's semaphore slot is released once and the device counted.
     ''' </summary>
-    Private Sub ProcessDeviceAsync(device As Tuple(Of String, String), instantCommands As List(Of String), credentialsList As List(Of CredentialInfo), targetPortsList As List(Of Integer),
-                                   failedSshDevices As ConcurrentBag(Of Tuple(Of String, String)), failedPingDevices As ConcurrentBag(Of Tuple(Of String, String)), newlyIdentifiedDevices As ConcurrentBag(Of Tuple(Of String, String)),
-                                   performPing As Boolean, numPingAttempts As Integer, performBuildNewList As Boolean,
-                                   currentNameIdentifier As String, runtimeErrorLogFileNameFull As String,
-                                   currentSaveOutputState As Boolean, currentSaveCleanMode As Boolean,
-                                   concurrencySemaphore As SemaphoreSlim, cancellationToken As CancellationToken)
+    Private Sub ProcessDevice(device As Tuple(Of String, String), scriptCommands As List(Of String), credentialsList As List(Of CredentialInfo), targetPortsList As List(Of Integer),
+                              failedSshDevices As ConcurrentBag(Of Tuple(Of String, String)), failedPingDevices As ConcurrentBag(Of Tuple(Of String, String)), newlyIdentifiedDevices As ConcurrentBag(Of Tuple(Of String, String)),
+                              performPing As Boolean, numPingAttempts As Integer, performBuildNewList As Boolean,
+                              currentNameIdentifier As String, runtimeErrorLogFileNameFull As String,
+                              currentSaveOutputState As Boolean, currentSaveCleanMode As Boolean,
+                              concurrencySemaphore As SemaphoreSlim, cancellationToken As CancellationToken)
         Dim ip As String = device.Item1, deviceName As String = device.Item2
         Try
             If cancellationToken.IsCancellationRequested Then LogMessage($"[{ip}] Skipped: the run was cancelled.", False, True) : Return
@@ -354,7 +354,7 @@ Partial Public Class Form1
             Dim rawOutput As New StringBuilder(), savedOutput As New StringBuilder()
             If Not currentSaveCleanMode Then savedOutput.AppendLine($"# Device: {deviceName} ({ip}) - Port: {connectedPort} - User: {connectedUser} - {DateTime.Now:yyyy-MM-dd HH:mm:ss}")
             Using client
-                For Each scriptLine As String In instantCommands
+                For Each scriptLine As String In scriptCommands
                     If cancellationToken.IsCancellationRequested Then LogMessage($"[{ip}] Script stopped: the run was cancelled.", False, True) : Exit For
                     Dim line As String = scriptLine.Trim()
                     If line = "" OrElse line.StartsWith("#") Then Continue For
@@ -442,8 +442,8 @@ Partial Public Class Form1
         Dim failedSsh As New ConcurrentBag(Of Tuple(Of String, String)), failedPing As New ConcurrentBag(Of Tuple(Of String, String))
         LogMessage($"--- Testing script '{scriptListComboBox.SelectedItem}' on {deviceIp} ---")
         testScriptSingleDeviceButton.Enabled = False
-        Await Task.Run(Sub() ProcessDeviceAsync(Tuple.Create(deviceIp, deviceIp), commands, credentialsList, ports, failedSsh, failedPing, New ConcurrentBag(Of Tuple(Of String, String)),
-                                                performPing, numPingAttempts, False, String.Empty, runtimeLog, False, False, New SemaphoreSlim(0, 1), CancellationToken.None))
+        Await Task.Run(Sub() ProcessDevice(Tuple.Create(deviceIp, deviceIp), commands, credentialsList, ports, failedSsh, failedPing, New ConcurrentBag(Of Tuple(Of String, String)),
+                                           performPing, numPingAttempts, False, String.Empty, runtimeLog, False, False, New SemaphoreSlim(0, 1), CancellationToken.None))
         LogMessage($"--- Test on {deviceIp} finished: {If(failedPing.Any(), "no answer to ping", If(failedSsh.Any(), "SSH failed on every port and credential", "script run, results above"))} ---")
         UpdateScriptControlsState()
     End Sub

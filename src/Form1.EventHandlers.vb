@@ -131,9 +131,9 @@ Partial Public Class Form1
         If networkComboBox.SelectedItem Is Nothing Then Return
         Dim profileName As String = networkComboBox.SelectedItem.ToString()
         Dim profilePath As String = Path.Combine(networksRootPath, profileName)
-        routerSubfolderPath = Path.Combine(profilePath, ROUTERS_SUBFOLDER_NAME_CONST)
-        logsSubfolderPath = Path.Combine(profilePath, LOGS_SUBFOLDER_NAME_CONST)
-        deviceResponsesSubfolderPath = Path.Combine(profilePath, DEVICE_RESPONSES_SUBFOLDER_NAME_CONST)
+        routerSubfolderPath = Path.Combine(profilePath, ROUTERS_SUBFOLDER_NAME)
+        logsSubfolderPath = Path.Combine(profilePath, LOGS_SUBFOLDER_NAME)
+        deviceResponsesSubfolderPath = Path.Combine(profilePath, DEVICE_RESPONSES_SUBFOLDER_NAME)
         credentialsFilePath = Path.Combine(profilePath, credentialsFileName)
         EnsureDirectoryExists(routerSubfolderPath, "Routers folder") : EnsureDirectoryExists(logsSubfolderPath, "Logs folder") : EnsureDirectoryExists(deviceResponsesSubfolderPath, "Device Responses folder")
         ' Scripts are global and stay as they are.

@@ -97,9 +97,9 @@ Partial Public Class Form1
     Private Const NETWORKS_SUBFOLDER_NAME As String = "networks"
     Private Const DEFAULT_NETWORK_PROFILE_NAME As String = "Default"
     Private Const GLOBAL_SCRIPTS_FOLDER_NAME As String = "scripts"
-    Private Const LOGS_SUBFOLDER_NAME_CONST As String = "logs"
-    Private Const ROUTERS_SUBFOLDER_NAME_CONST As String = "routers"
-    Private Const DEVICE_RESPONSES_SUBFOLDER_NAME_CONST As String = "device-responses"
+    Private Const LOGS_SUBFOLDER_NAME As String = "logs"
+    Private Const ROUTERS_SUBFOLDER_NAME As String = "routers"
+    Private Const DEVICE_RESPONSES_SUBFOLDER_NAME As String = "device-responses"
 
     Private appDataRootPath As String
     Private networksRootPath As String

@@ -305,7 +305,7 @@ Public Class FormAskAI
         Me.aiResponseRichTextBox.Text = "Thinking..."
         Me.Cursor = Cursors.WaitCursor
 
-        Dim userQ As String = userQuestionTextBox.Text
+        Dim userQuestion As String = userQuestionTextBox.Text
         Dim promptBuilder As New StringBuilder()
         promptBuilder.AppendLine("You are a helpful assistant for a user of a 'Mass Updater SSH Tool'.")
         promptBuilder.AppendLine("This tool executes scripts line by line on SSH devices.")
@@ -335,7 +335,7 @@ Public Class FormAskAI
         promptBuilder.AppendLine(Me.selectedScriptContent)
         promptBuilder.AppendLine("--- SCRIPT END ---")
         promptBuilder.AppendLine()
-        promptBuilder.AppendLine($"The user's question is: How can I make the script do the following: '{userQ}'")
+        promptBuilder.AppendLine($"The user's question is: How can I make the script do the following: '{userQuestion}'")
         promptBuilder.AppendLine("Please provide a concise answer, focusing on how to achieve the user's goal using the described scripting capabilities. If relevant, provide example script lines formatted with triple backticks.")
 
         Try
