@@ -71,7 +71,7 @@ Partial Public Class Form1
 
     ' --- Ping Logic ---
 
-    ' Event handler for the checkPingCheckBox
+    ' Event handler for the pingBeforeSshCheckBox
     Private Sub UpdatePingControlsState(sender As Object, e As EventArgs) Handles pingBeforeSshCheckBox.CheckedChanged
         Dim checkBox = TryCast(sender, CheckBox)
         If checkBox IsNot Nothing Then

@@ -19,7 +19,6 @@ Partial Public Class Form1
     ''' Orchestrates the core SSH concurrent process.
     ''' </summary>
     Private Async Sub runButton_Click(sender As Object, e As EventArgs) Handles runButton.Click
-        ' Start Process Logic 
         Dim useSubnet As Boolean = (useSubnetCheckBox IsNot Nothing AndAlso useSubnetCheckBox.Checked)
         Dim performPing As Boolean = (pingBeforeSshCheckBox IsNot Nothing AndAlso pingBeforeSshCheckBox.Checked)
         Dim numPingAttempts As Integer = 1 ' Default to 1 attempt
@@ -63,7 +62,6 @@ Partial Public Class Form1
         ' throws for a maximum count below 1. Convert.ToInt32 on a Decimal rounds half to even, so
         ' 2.5 becomes 2 and 3.5 becomes 4.
         If concurrencyNumericUpDown IsNot Nothing Then concurrencyLimit = Convert.ToInt32(concurrencyNumericUpDown.Value) : If concurrencyLimit < 1 Then concurrencyLimit = 1
-        ' Concurrent Port Logic 
         Dim targetPortsList As List(Of Integer)
         ' Port 22 is used here only when the TextBox itself is missing.
         Dim portsInputString As String = If(portsTextBox IsNot Nothing, portsTextBox.Text, "22") ' Default to 22 if TextBox is somehow null
@@ -87,7 +85,6 @@ Partial Public Class Form1
         ' work from these values and never read the controls.
         Dim currentSaveOutputState As Boolean = If(saveOutputCheckBox IsNot Nothing, saveOutputCheckBox.Checked, False)
 
-        ' Concurrent UI Setup and Path Logic 
         SetUIEnabledState(False, False) : logTextBox.Clear()
         LogMessage($"Starting SSH process with concurrency: {concurrencyLimit}... (Click Stop to Cancel)", False, False)
         If performPing Then LogMessage($"Ping before SSH: ENABLED ({numPingAttempts} attempt(s))", False, False) Else LogMessage("Ping before SSH: DISABLED", False, False)
@@ -125,7 +122,6 @@ Partial Public Class Form1
         Dim runtimeErrorLogFileNameFull As String = Path.Combine(logsSubfolderPath, $"runtime-{DateTime.Now:yyyy-MM-dd_HH-mm-ss}.log")
         LogMessage($"Runtime command errors will be logged to: {Path.GetFileName(runtimeErrorLogFileNameFull)} (in profile's logs folder)", False, False)
 
-        ' Concurrent [Instant IP/Subnet Processing Logic]
         Dim devicesToProcess As List(Of Tuple(Of String, String)) = Nothing : Dim sourceListForNewList As String = "N/A (Subnet Mode)"
         If useSubnet Then
             LogMessage($"Attempting to generate IPs from subnet input: {subnetTextBox.Text}", False, False)
@@ -175,7 +171,6 @@ Partial Public Class Form1
         LogMessage($"Loaded {devicesToProcess.Count} target devices, {scriptCommands.Count} script lines (incl. comments/logic), {credentialsList.Count} credentials.", False, False)
         StartProgressTracking(devicesToProcess.Count) : LogMessage("---", False, False)
 
-        ' Initialize Components and Start Tasks 
         Dim failedSshDevices As New ConcurrentBag(Of Tuple(Of String, String)) : Dim failedPingDevices As New ConcurrentBag(Of Tuple(Of String, String)) : Dim newlyIdentifiedDevices As New ConcurrentBag(Of Tuple(Of String, String))
         ' The initial and maximum counts are equal, so every slot starts free.
         Dim concurrencySemaphore As New SemaphoreSlim(concurrencyLimit, concurrencyLimit) : Dim tasks As New List(Of Task)()
@@ -205,7 +200,7 @@ Partial Public Class Form1
             ' inside a task is rethrown here and reaches the general Exception handler.
             Await Task.WhenAll(tasks) ' Wait for All Operations to Complete
 
-            ' Concurrent New List Generation Logic 
+            ' The new router list, from the names found
             If performBuildNewList AndAlso Not cancellationToken.IsCancellationRequested AndAlso newlyIdentifiedDevices.Any() Then
                 Dim finalNewListDevicesSorted As List(Of Tuple(Of String, String)) = newlyIdentifiedDevices.OrderBy(Function(t) t.Item1).ToList() : Dim sbNewListCsv As New StringBuilder() : sbNewListCsv.AppendLine("IP,Name") : For Each deviceTuple In finalNewListDevicesSorted : sbNewListCsv.AppendLine($"{deviceTuple.Item1},{QuoteCsvField(deviceTuple.Item2)}") : Next
                 Try
@@ -227,7 +222,7 @@ Partial Public Class Form1
                 LogMessage("INFO: Build List was enabled, but process was cancelled before list could be saved.", False, False)
             End If
 
-            ' Concurrent Failure Log Generation Logic (Split Output) 
+            ' The failure log, with ping and SSH failures in their own sections
             If Not cancellationToken.IsCancellationRequested Then
                 If failedSshDevices.Any() OrElse failedPingDevices.Any() Then
                     Dim currentFailureLogFileNameFull As String = String.Empty

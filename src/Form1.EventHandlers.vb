@@ -4,7 +4,7 @@ Imports System.Text         ' For StringBuilder
 Partial Public Class Form1
     Inherits Form
 
-    ' --- Settings Management (updated for Ping and BuildList) ---
+    ' --- Settings Management ---
     Private Sub SaveApplicationSettings()
         ' This method only assigns My.Settings values and logs each one. Nothing here writes them
         ' to disk, so the caller has to save the settings afterwards.
@@ -41,14 +41,13 @@ Partial Public Class Form1
         LogMessage($"Saved LastPortsText: '{My.Settings.LastPortsText}'")
         My.Settings.LastConcurrencyValue = concurrencyNumericUpDown.Value
         LogMessage($"Saved LastConcurrencyValue: {My.Settings.LastConcurrencyValue}")
-        My.Settings.LastPingBeforeSshState = pingBeforeSshCheckBox.Checked ' <<< SAVE NEW PING STATE
+        My.Settings.LastPingBeforeSshState = pingBeforeSshCheckBox.Checked
         LogMessage($"Saved LastPingBeforeSshState: {My.Settings.LastPingBeforeSshState}")
 
-        ' <<< NEW: Save Last Ping Attempts Value >>>
         My.Settings.LastPingAttempts = Convert.ToInt32(pingAttemptsNumericUpDown.Value)
         LogMessage($"Saved LastPingAttempts: {My.Settings.LastPingAttempts}")
 
-        My.Settings.LastBuildListState = buildListCheckBox.Checked ' <<< SAVE NEW BUILD LIST STATE
+        My.Settings.LastBuildListState = buildListCheckBox.Checked
         LogMessage($"Saved LastBuildListState: {My.Settings.LastBuildListState}")
         My.Settings.LastNewListNameText = newListNameTextBox.Text
         LogMessage($"Saved LastNewListNameText: '{My.Settings.LastNewListNameText}'")
@@ -295,7 +294,6 @@ Partial Public Class Form1
         helpMessage.AppendLine("  Example: # This is a comment")
         helpMessage.AppendLine("  Example: ! This is also a comment (if you adapt ReadScriptCommands to handle '!' too)")
         helpMessage.AppendLine()
-        ' --- ADDED HELP FOR VARIABLES ---
         helpMessage.AppendLine("- Variables:")
         helpMessage.AppendLine("  - Declaration: VARIABLE my_var=""some value here""")
         helpMessage.AppendLine("    (The keyword 'VARIABLE' is case-insensitive. Variable names should start with a letter or underscore, followed by letters, numbers, or underscores. The value must be enclosed in double quotes.)")

@@ -87,7 +87,7 @@ Partial Public Class Form1
 
     ' Parses a comma-separated port list; defaults to 22
     Private Function ParsePortString(ByVal portString As String) As List(Of Integer)
-        LogMessage($"STUB: ParsePortString called with: {portString}", False, False)
+        LogMessage($"ParsePortString called with: {portString}", False, False)
         Dim ports As New List(Of Integer)()
         If String.IsNullOrWhiteSpace(portString) Then
             ports.Add(22)
@@ -111,7 +111,7 @@ Partial Public Class Form1
 
     ' Parses the subnet input string (comma-separated CIDR blocks)
     Private Function ParseAndGenerateIPsFromSubnetInput(ByVal subnetInputString As String) As List(Of Tuple(Of String, String))
-        LogMessage($"ParseAndGenerateIPsFromSubnetInput: Processing input '{subnetInputString}' using USER'S ORIGINAL LOGIC (STUBBED).", False, False)
+        LogMessage($"ParseAndGenerateIPsFromSubnetInput: Processing input '{subnetInputString}'.", False, False)
         Dim allGeneratedIPs As New List(Of Tuple(Of String, String))
         ' The input must not be Nothing, because Split is called on it directly.
         Dim individualSubnetInputs As String() = subnetInputString.Split(","c)
@@ -142,7 +142,7 @@ Partial Public Class Form1
                 LogMessage($"Error during CIDR prefix check for '{trimmedSingleSubnet}': {ex.Message.Split(vbCrLf)(0)}", False, False)
             End Try
 
-            LogMessage($"Parsing CIDR (User Logic Stub): {trimmedSingleSubnet}", False, False)
+            LogMessage($"Parsing CIDR: {trimmedSingleSubnet}", False, False)
             currentSubnetIPs = GetIPsFromCIDRString(trimmedSingleSubnet)
             If currentSubnetIPs IsNot Nothing AndAlso currentSubnetIPs.Any() Then
                 For Each ipStr As String In currentSubnetIPs
@@ -150,15 +150,15 @@ Partial Public Class Form1
                     ' the name.
                     allGeneratedIPs.Add(Tuple.Create(ipStr, ipStr))
                 Next
-                LogMessage($"Generated {currentSubnetIPs.Count} IPs from {trimmedSingleSubnet} (User Logic Stub).", False, False)
+                LogMessage($"Generated {currentSubnetIPs.Count} IPs from {trimmedSingleSubnet}.", False, False)
             Else
-                LogMessage($"WARN: No IPs generated or error parsing CIDR: {trimmedSingleSubnet} (User Logic Stub). It will be skipped.", False, False)
+                LogMessage($"WARN: No IPs generated or error parsing CIDR: {trimmedSingleSubnet}. It will be skipped.", False, False)
             End If
         Next
         ' Nothing, not an empty list, signals that no block produced any address. Overlapping
         ' blocks are not de-duplicated.
         If allGeneratedIPs.Count = 0 Then
-            LogMessage("ERROR: No valid IPs generated from any subnet input (User Logic Stub).", False, False)
+            LogMessage("ERROR: No valid IPs generated from any subnet input.", False, False)
             Return Nothing
         End If
         Return allGeneratedIPs
@@ -430,7 +430,6 @@ Partial Public Class Form1
             LogMessage($"Error loading LastCleanOutputState: {ex.Message}. Using default.", False, True)
         End Try
 
-        ' *** LOAD last selected subfolder ***
         ' The setting is only read here; a subfolder the profile does not hold leaves the selection.
         If outputSubfolderComboBox IsNot Nothing AndAlso outputSubfolderComboBox.Items.Contains(My.Settings.LastOutputSubfolder) Then
             outputSubfolderComboBox.SelectedItem = My.Settings.LastOutputSubfolder

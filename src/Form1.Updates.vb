@@ -13,11 +13,6 @@ Imports System.Net.NetworkInformation ' For Ping
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-#Region "Constants and Properties"
-    ' --- Constants for Auto-Update ---
-
-#End Region
-
 #Region "Credential Types"
 
     Private Class CredentialInfo
