@@ -1,22 +1,7 @@
-Imports System.Net.NetworkInformation
-Imports Renci.SshNet
-Imports System.Net.Mail
 Imports System.IO
-Imports System.Threading.Thread
-Imports Renci.SshNet.Common
-Imports System.Net
-Imports System.Threading
-Imports Renci.SshNet.Sftp
 Imports System.Text
-Imports System.ComponentModel
 Imports System.Text.RegularExpressions
-Imports System.Diagnostics
-Imports System.Reflection
-Imports System.Collections.Concurrent
-Imports System.Configuration
-Imports System.ComponentModel.TypeConverter
 Imports System.Text.Json
-Imports System.Security.Cryptography ' Required for DPAPI
 
 Partial Public Class Form1
     Inherits Form

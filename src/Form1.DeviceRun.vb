@@ -1,14 +1,9 @@
 Imports System.IO
-Imports System.Net.NetworkInformation
 Imports System.Text
 Imports System.Threading
-Imports System.Threading.Tasks
 Imports Renci.SshNet ' Requires NuGet package
 Imports Renci.SshNet.Common
-Imports System.IO.Compression ' For ZipArchive
 Imports System.Collections.Concurrent
-Imports System.Security.Cryptography
-Imports System.Text.Json
 
 
 Partial Public Class Form1

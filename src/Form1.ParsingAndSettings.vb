@@ -1,5 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Text ' Required for Encoding
 Imports System.IO          ' For File and Directory operations
 

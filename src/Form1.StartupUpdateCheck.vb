@@ -1,5 +1,3 @@
-Imports renci.sshnet
-
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 

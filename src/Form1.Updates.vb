@@ -1,14 +1,8 @@
 Imports System.ComponentModel
-Imports System.Diagnostics
 Imports System.IO
 Imports System.Net
 Imports System.Net.Cache
 Imports System.Net.Http
-Imports System.Runtime.Versioning
-Imports System.Text.Json
-Imports System.Threading
-Imports Microsoft.Win32 ' For Registry access
-Imports System.Net.NetworkInformation ' For Ping
 
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form

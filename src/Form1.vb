@@ -1,16 +1,6 @@
 Imports System.Text.RegularExpressions
-Imports System.Windows.Forms
-Imports System.Net.Sockets
 Imports System.Threading
-Imports System.Collections.Concurrent
-Imports System.Diagnostics
-Imports Renci.SshNet
-Imports System.ComponentModel
-Imports System.Text.Json
-Imports System.Net.Http
-Imports System.Net.NetworkInformation
 Imports System.Security.Cryptography
-Imports System.Xml
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class Form1

@@ -1,6 +1,3 @@
-Imports System.Runtime.Intrinsics
-Imports System.Windows.Forms.VisualStyles.VisualStyleElement
-
 Public Class FormApiKeySetup
     Public Sub New()
         ' This call is required by the designer.
