@@ -331,7 +331,7 @@ Partial Public Class Form1
             End If
 
             ' Step 1: Deserialize into data transfer objects
-            Dim loadedCredentialDTOs As List(Of CredentialInfoDTO) = System.Text.Json.JsonSerializer.Deserialize(Of List(Of CredentialInfoDTO))(jsonString, CType(Nothing, JsonSerializerOptions))
+            Dim loadedCredentialDTOs As List(Of CredentialInfoDTO) = System.Text.Json.JsonSerializer.Deserialize(Of List(Of CredentialInfoDTO))(jsonString)
 
             ' Step 2: Iterate and Decrypt Passwords
             For Each dto As CredentialInfoDTO In loadedCredentialDTOs

@@ -236,7 +236,7 @@ Partial Public Class Form1
                         Dim sbFailLog As New StringBuilder()
                         sbFailLog.AppendLine($"# Failure Log - Run Ended {timestampFail:G}")
                         If useSubnet Then sbFailLog.AppendLine($"# Subnet Input: {subnetTextBox.Text}") Else sbFailLog.AppendLine($"# Router List: {sourceListForNewList}")
-                        sbFailLog.AppendLine($"# Script File: {scriptListComboBox.SelectedItem.ToString()}")
+                        sbFailLog.AppendLine($"# Script File: {scriptListComboBox.SelectedItem}")
                         sbFailLog.AppendLine($"# Concurrency: {concurrencyLimit}")
                         sbFailLog.AppendLine($"# Ping before SSH: {performPing} ({If(performPing, numPingAttempts.ToString(), "N/A")} attempt(s))")
                         sbFailLog.AppendLine($"# Total devices with issues: {failedSshDevices.Count + failedPingDevices.Count}")
@@ -274,7 +274,7 @@ Partial Public Class Form1
         Catch ex As OperationCanceledException
             LogMessage($"Operation was cancelled: {ex.Message.Split(vbCrLf)(0)}", False, False)
         Catch ex As Exception
-            LogMessage($"FATAL ERROR during concurrent task management: {ex.ToString()}", False, False)
+            LogMessage($"FATAL ERROR during concurrent task management: {ex}", False, False)
             MessageBox.Show(Me, $"Unexpected error during SSH process: {ex.Message}", "Critical Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             If cancellationToken.IsCancellationRequested Then
                 LogMessage("--- Process was also Cancelled By User ---", False, False)
@@ -380,7 +380,7 @@ Partial Public Class Form1
                         lastOutput = ex.Message
                         AppendToRuntimeLog(runtimeErrorLogFileNameFull, $"{ip} ({deviceName}) '{commandText}' failed: {ex.Message}")
                     End Try
-                    LogMessage($"[{ip}] < {Left(lastOutput.Trim(), 200)}")
+                    LogMessage($"[{ip}] < {Strings.Left(lastOutput.Trim(), 200)}")
                     rawOutput.Append(lastOutput)
                     If Not currentSaveCleanMode Then savedOutput.AppendLine($"--- [{commandTime:yyyy-MM-dd HH:mm:ss}] {commandText} ---")
                     savedOutput.Append(lastOutput)

@@ -324,16 +324,6 @@ Partial Public Class Form1
         Return [field]
     End Function
 
-    ''' <summary>
-    ''' Nothing and the empty string both return an empty string before the length is checked. A
-    ''' length longer than the string returns the whole string.
-    ''' </summary>
-    Public Function Left(ByVal str As String, ByVal length As Integer) As String
-        If String.IsNullOrEmpty(str) Then Return String.Empty
-        If length < 0 Then Throw New ArgumentOutOfRangeException("length", "Length cannot be less than zero.")
-        Return If(str.Length <= length, str, str.Substring(0, length))
-    End Function
-
     Private Sub LoadApplicationSettings()
         LogMessage("Loading application settings...", False, False)
         Try

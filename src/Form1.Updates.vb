@@ -179,8 +179,7 @@ Partial Public Class Form1
                 AddHandler backgroundWorker.DoWork, Sub(bwSender, bwE)
                                                         Dim bw = CType(bwSender, BackgroundWorker)
                                                         Try
-                                                            Dim client As New HttpClientHandler()
-                                                            Using httpClient As New HttpClient(client)
+                                                            Using httpClient As New HttpClient()
                                                                 Dim response As HttpResponseMessage = httpClient.GetAsync(DownloadUrlFromServer, HttpCompletionOption.ResponseHeadersRead).GetAwaiter().GetResult()
                                                                 response.EnsureSuccessStatusCode()
 
@@ -269,10 +268,10 @@ Partial Public Class Form1
             If CheckForUpdates() Then
                 ' We need to switch back to the UI thread to show a MessageBox
                 Invoke(Sub()
-                           Dim message As String = $"A new version ({LatestVersionFromServer.ToString()}) of {APP_NAME} is available." &
+                           Dim message As String = $"A new version ({LatestVersionFromServer}) of {APP_NAME} is available." &
                                vbCrLf & vbCrLf &
                                "Release Notes:" & vbCrLf &
-                               $"{ReleaseNotesFromServer}" & vbCrLf & vbCrLf &
+                               ReleaseNotesFromServer & vbCrLf & vbCrLf &
                                "Would you like to download and install it now?"
                            Dim result = MessageBox.Show(Me, message, "Update Available", MessageBoxButtons.YesNo, MessageBoxIcon.Information)
                            If result = DialogResult.Yes Then

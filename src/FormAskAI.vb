@@ -5,7 +5,6 @@ Imports System.Text.Json.Nodes
 
 Public Class FormAskAI
 
-    Private initialContext As String
     Private selectedScriptContent As String
     ''' <summary>
     ''' Empty means there is nothing to copy. The copy button is enabled only after this is filled.
