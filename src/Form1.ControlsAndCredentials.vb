@@ -4,7 +4,6 @@ Imports System.Text.RegularExpressions
 Imports System.Text.Json
 
 Partial Public Class Form1
-    Inherits Form
 
     ' --- Subnet Handling Logic ---
 

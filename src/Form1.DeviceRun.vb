@@ -7,7 +7,6 @@ Imports System.Collections.Concurrent
 
 
 Partial Public Class Form1
-    Inherits Form
 
     ''' <summary>
     ''' Handles the click event of the Run button.

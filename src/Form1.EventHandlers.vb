@@ -2,7 +2,6 @@ Imports System.IO         ' For Path, Directory, File
 Imports System.Text         ' For StringBuilder
 
 Partial Public Class Form1
-    Inherits Form
 
     ' --- Settings Management ---
     Private Sub SaveApplicationSettings()

@@ -2,7 +2,6 @@ Imports System.Text ' Required for Encoding
 Imports System.IO          ' For File and Directory operations
 
 Partial Public Class Form1
-    Inherits System.Windows.Forms.Form
 
     Private Sub SetUIEnabledState(enabled As Boolean, Optional operationCancelled As Boolean = False)
         If Me.InvokeRequired Then

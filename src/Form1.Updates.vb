@@ -5,7 +5,6 @@ Imports System.Net.Cache
 Imports System.Net.Http
 
 Partial Public Class Form1
-    Inherits System.Windows.Forms.Form
 
 #Region "Credential Types"
 
