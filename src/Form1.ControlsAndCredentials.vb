@@ -582,7 +582,7 @@ Partial Public Class Form1
 
     ' --- Subnet Validation Logic ---
 
-    ' Check if a string looks like a valid subnet input: single octet subnet, simple CIDR subnet (/24 or /16), or a list of valid single octet subnets separated by commas.
+    ' Check that the input is one or more CIDR blocks (address/prefix), separated by commas.
     Private Function IsValidSubnet(subnetInput As String) As Boolean
         ' Null or whitespace input is invalid
         If String.IsNullOrWhiteSpace(subnetInput) Then

@@ -260,7 +260,7 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' This function runs in the background to check for updates and prompt the user.
+    ''' Checks for updates and, when a newer version is found, asks the user whether to install it.
     ''' </summary>
     Private Sub CheckForApplicationUpdates()
         Try
